@@ -111,6 +111,7 @@ Friend Class ControlParameters
 
             Dim newSection2 As New CollapsingControlsSection(LoadResource("ControlsToolbox2_Title"), ctrlsToolboxTab2)
             Me.ControlCollapsible1.AddSection(newSection2)
+            Me.ControlCollapsible1.AddSection(newSectionNoTitle)
 
 #End Region
 #Region "set my label on top"
@@ -824,8 +825,8 @@ ErrHand:
             strValue = fieldValue.ToString
         End If
 
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(wsResources)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(FoundRange)
+        If System.Runtime.InteropServices.Marshal.IsComObject(wsResources) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(wsResources)
+        If System.Runtime.InteropServices.Marshal.IsComObject(FoundRange) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(FoundRange)
 
         Return strValue
 

@@ -240,7 +240,7 @@ Partial Friend Class LoadReportData
                         Next
                     Else
                         For i As Integer = 1 To tmpVar.Length
-                            If Not IsNumeric(Right(tmpVar, tmpVar.Length - i)) Then
+                            If Not IsNumeric(Right(tmpVar, i + 1)) Then
                                 tmpVar = tmpVar.Insert(tmpVar.Length - i, " ")
                                 Exit For
                             End If
@@ -357,6 +357,19 @@ Partial Friend Class LoadReportData
         End While
     End Sub
 #End Region
+#Region "DrawTextBox"
+    Private Sub DrawTextBox(totColumns As Integer, i As Integer, sheet As Ws)
+        ' Rows 3 to 5 above the column headers: client, business year, BAB, view and the sheet's
+        ' cost centre, one a line, in one merged and bordered box.
+        With sheet.Range(sheet.Cells(3, 1), sheet.Cells(5, totColumns))
+            .Merge()
+            .Value = String.Join(vbLf, _client.Name, _businessYear.Name, _bab.Name, _designView.Name, _desNds.Item(i).Name)
+            For Each edge As Excel.XlBordersIndex In {Excel.XlBordersIndex.xlEdgeLeft, Excel.XlBordersIndex.xlEdgeTop, Excel.XlBordersIndex.xlEdgeRight, Excel.XlBordersIndex.xlEdgeBottom}
+                .Borders(edge).LineStyle = Excel.XlLineStyle.xlContinuous
+            Next
+        End With
+    End Sub
+#End Region
 #Region "SetFormat"
     Private Sub SetFormat(rng As Excel.Range, tmpWs As Ws)
         Dim desNode As Excel.Range
@@ -370,8 +383,8 @@ Partial Friend Class LoadReportData
             If desNode.Value() = "1" Then
                 desNode.Value() = ""
             End If
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(tmpCells)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(desNode)
+            If System.Runtime.InteropServices.Marshal.IsComObject(tmpCells) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(tmpCells)
+            If System.Runtime.InteropServices.Marshal.IsComObject(desNode) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(desNode)
         Next i
     End Sub
 #End Region

@@ -9,6 +9,14 @@ Partial Public NotInheritable Class ThisWorkbook
     <System.Diagnostics.DebuggerNonUserCodeAttribute(), _
      System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Tools.Office.ProgrammingModel.dll", "14.0.0.0"), _
      System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)> _
+    Public Sub New(ByVal factory As Global.Microsoft.Office.Tools.Excel.Factory, ByVal serviceProvider As Global.System.IServiceProvider)
+        MyBase.New(factory, serviceProvider, "ThisWorkbook", "ThisWorkbook")
+        Globals.Factory = factory
+    End Sub
+
+    <System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Tools.Office.ProgrammingModel.dll", "14.0.0.0"), _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)> _
     Protected Overrides Sub Initialize()
         MyBase.Initialize()
         Me.ThisApplication = Me.GetHostItem(Of Microsoft.Office.Interop.Excel.Application)(GetType(Microsoft.Office.Interop.Excel.Application), "Application")
@@ -117,4 +125,34 @@ Partial Public NotInheritable Class ThisWorkbook
         Me.ActionsPane.Dispose()
         MyBase.OnShutdown()
     End Sub
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Tools.Office.ProgrammingModel.dll", "14.0.0.0")> _
+Partial Friend NotInheritable Class Globals
+
+    Private Sub New()
+        MyBase.New()
+    End Sub
+
+    Private Shared _ThisWorkbook As ThisWorkbook
+
+    Private Shared _factory As Global.Microsoft.Office.Tools.Excel.Factory
+
+    Friend Shared Property ThisWorkbook() As ThisWorkbook
+        Get
+            Return _ThisWorkbook
+        End Get
+        Set(ByVal value As ThisWorkbook)
+            _ThisWorkbook = value
+        End Set
+    End Property
+
+    Friend Shared Property Factory() As Global.Microsoft.Office.Tools.Excel.Factory
+        Get
+            Return _factory
+        End Get
+        Set(ByVal value As Global.Microsoft.Office.Tools.Excel.Factory)
+            _factory = value
+        End Set
+    End Property
 End Class

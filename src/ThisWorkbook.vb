@@ -1,4 +1,4 @@
-Imports Atus.Obolus
+Imports Ixtelix.Obolus
 Imports Excel = Microsoft.Office.Interop.Excel
 
 Partial Public NotInheritable Class ThisWorkbook
@@ -11,7 +11,13 @@ Partial Public NotInheritable Class ThisWorkbook
     Private WithEvents lrd As LoadReportData
 
     ''' <summary>'''Button Login</summary>
-    Private WithEvents cmdLogin As Button
+    Private WithEvents cmdLogin As New Button
+
+    Private oboApp As Api.Application
+
+    Private isLogged As Api.MessageTransmitter.Types.MessageBasis.Status
+
+    Private ctrlLogo As Controls.ControlLogo
 
     Private Sub ThisWorkbook_Startup(sender As Object, e As EventArgs) Handles Me.Startup
         Try
@@ -88,7 +94,7 @@ Partial Public NotInheritable Class ThisWorkbook
             ctrlParameters.SaveLastSettings()
         End If
         If oboApp IsNot Nothing Then
-            DirectCast(oboApp, Atus.Data.BaseManager(Of Atus.Obolus.Dal.OboDataSet)).Dispose()
+            DirectCast(oboApp, Ixtelix.Data.BaseManager(Of Ixtelix.Obolus.Dal.OboDataSet)).Dispose()
         End If
         oboApp = Nothing
         If ctrlParameters IsNot Nothing Then
@@ -169,7 +175,7 @@ Partial Public NotInheritable Class ThisWorkbook
         End If
 
         ' user language
-        Dim language = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\ATUS\Obolus\Projekt", "Sprache", "D"))
+        Dim language = CStr(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\IXTELIX\Obolus\Projekt", "Sprache", "D"))
         If String.IsNullOrWhiteSpace(language) Then language = "D"
         ' Column B holds English (E), C German (D), D French (F); any other code uses column C.
         Dim column = 3
@@ -197,8 +203,8 @@ Partial Public NotInheritable Class ThisWorkbook
         End If
         If resourceValue IsNot Nothing Then errorText = resourceValue.ToString()
         ' Releases the COM references taken by this call.
-        Runtime.InteropServices.Marshal.ReleaseComObject(wsResource)
-        Runtime.InteropServices.Marshal.ReleaseComObject(foundRange)
+        If Runtime.InteropServices.Marshal.IsComObject(wsResource) Then Runtime.InteropServices.Marshal.ReleaseComObject(wsResource)
+        If Runtime.InteropServices.Marshal.IsComObject(foundRange) Then Runtime.InteropServices.Marshal.ReleaseComObject(foundRange)
         Return errorText
     End Function
 
