@@ -13,7 +13,7 @@ Public Class HostWindow
     Public ReadOnly Document As Excel.Workbook
     Public ReadOnly Customization As CostReport_I.ThisWorkbook
     Public ReadOnly TaskPane As New Panel With {.Dock = DockStyle.Right, .Width = 300, .Visible = False}
-    Private closed As Boolean
+    Private documentClosed As Boolean
 
     Public Sub New(documentPath As String)
         Me.Text = IO.Path.GetFileName(documentPath) & " - Excel"
@@ -34,8 +34,8 @@ Public Class HostWindow
     End Sub
 
     ''' <summary>A new document: a first, active sheet and the sheet "Resources" from Resources.tsv.</summary>
-    Private Shared Sub MakeDocument(documentPath As String)
-        Dim tsv = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(CostReport_I.ThisWorkbook).Assembly.Location), "Resources.tsv")
+    Public Shared Sub MakeDocument(documentPath As String)
+        Dim tsv = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Resources.tsv")
         Using book As New XLWorkbook()
             book.AddWorksheet("Sheet1").SetTabActive()
             Dim resources = book.AddWorksheet("Resources")
@@ -50,7 +50,7 @@ Public Class HostWindow
         End Using
     End Sub
 
-    Public Function GetService(serviceType As Type) As Object Implements IServiceProvider.GetService
+    Private Function ProvideService(serviceType As Type) As Object Implements IServiceProvider.GetService
         If serviceType Is GetType(Excel.Workbook) Then Return Me.Document
         If serviceType Is GetType(Excel.Application) Then Return Me.ExcelApp
         Return Nothing
@@ -67,17 +67,23 @@ Public Class HostWindow
         Next
     End Sub
 
+    ''' <summary>Showing and activating the window activate the document.</summary>
     Protected Overrides Sub OnActivated(e As EventArgs)
         MyBase.OnActivated(e)
-        If Not Me.closed Then Me.Document.Activate()
+        If Not Me.documentClosed Then Me.Document.Activate()
+    End Sub
+
+    Protected Overrides Sub OnShown(e As EventArgs)
+        MyBase.OnShown(e)
+        Me.Document.Activate()
     End Sub
 
     ''' <summary>Close: the document's BeforeClose, then the customization's shutdown.</summary>
     Protected Overrides Sub OnFormClosing(e As FormClosingEventArgs)
-        If Not Me.closed Then
+        If Not Me.documentClosed Then
             e.Cancel = Not Me.Document.Close()
             If e.Cancel Then Return
-            Me.closed = True
+            Me.documentClosed = True
             DirectCast(Me.Customization, IEntryPoint).OnShutdown()
         End If
         MyBase.OnFormClosing(e)
