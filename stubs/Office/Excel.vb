@@ -5,7 +5,6 @@ Imports Core = Microsoft.Office.Core
 Namespace Microsoft.Office.Interop.Excel
 
     Public Enum XlFindLookIn
-        xlFormulas = -4123
         xlValues = -4163
     End Enum
 
@@ -16,12 +15,10 @@ Namespace Microsoft.Office.Interop.Excel
 
     Public Enum XlSearchOrder
         xlByRows = 1
-        xlByColumns = 2
     End Enum
 
     Public Enum XlSearchDirection
         xlNext = 1
-        xlPrevious = 2
     End Enum
 
     Public Enum XlBordersIndex
@@ -55,8 +52,6 @@ Namespace Microsoft.Office.Interop.Excel
     End Enum
 
     Public Class Application
-        Private _displayTaskPane As Boolean
-
         Public Sub New()
             Me.Workbooks = New Workbooks(Me)
             Me.CommandBars = New Core.CommandBars(Me)
@@ -83,12 +78,8 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        Public Property DisplayDocumentActionTaskPane As Boolean
-            Get
-                Return _displayTaskPane
-            End Get
+        Public WriteOnly Property DisplayDocumentActionTaskPane As Boolean
             Set(value As Boolean)
-                _displayTaskPane = value
                 If Me.TaskPane IsNot Nothing Then Me.TaskPane.Visible = value
             End Set
         End Property
@@ -165,6 +156,7 @@ Namespace Microsoft.Office.Interop.Excel
             _fullName = fullName
             Me.Name = name
             Me.Worksheets = New Sheets(Me)
+            Me.Sheets = Me.Worksheets
             Me.Window = New Window(Me)
             Me.CustomDocumentProperties = New Core.DocumentProperties(book.CustomProperties)
         End Sub
@@ -173,14 +165,9 @@ Namespace Microsoft.Office.Interop.Excel
         Public ReadOnly Property Book As XLWorkbook
         Public ReadOnly Property Name As String
         Public ReadOnly Property Worksheets As Sheets
+        Public ReadOnly Property Sheets As Sheets
         Public ReadOnly Property CustomDocumentProperties As Core.DocumentProperties
         Friend ReadOnly Property Window As Window
-
-        Public ReadOnly Property Sheets As Sheets
-            Get
-                Return Me.Worksheets
-            End Get
-        End Property
 
         ' "" until saved.
         Public ReadOnly Property Path As String
@@ -280,10 +267,12 @@ Namespace Microsoft.Office.Interop.Excel
         Friend Sub New(parent As Workbook, sheet As IXLWorksheet)
             Me.Parent = parent
             Me.Sheet = sheet
+            Me.PageSetup = New PageSetup(Me)
         End Sub
 
         Public ReadOnly Property Parent As Workbook
         Public ReadOnly Property Sheet As IXLWorksheet
+        Public ReadOnly Property PageSetup As PageSetup
 
         ' ClosedXML refuses what Excel does: over 31 characters, any of []:*?/\, a name in use.
         Public Property Name As String
@@ -302,22 +291,12 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        Public ReadOnly Property PageSetup As PageSetup
-            Get
-                Return New PageSetup(Me)
-            End Get
-        End Property
-
         Public Sub Activate()
             Me.Sheet.SetTabActive()
         End Sub
 
         Public Sub Delete()
-            Dim book = Me.Parent.Book
-            Dim wasActive = Me.Sheet.TabActive
-            Dim position = Me.Sheet.Position
             Me.Sheet.Delete()
-            If wasActive AndAlso book.Worksheets.Count > 0 Then book.Worksheet(Math.Min(position, book.Worksheets.Count)).SetTabActive()
         End Sub
 
         Public Function Cells(Optional RowIndex As Object = Nothing, Optional ColumnIndex As Object = Nothing) As Range
@@ -397,23 +376,14 @@ Namespace Microsoft.Office.Interop.Excel
 
     ' Margins in points (ClosedXML's in inches).
     Public Class PageSetup
-        Private ReadOnly sheet As Worksheet
+        Private ReadOnly Ps As IXLPageSetup
 
         Friend Sub New(sheet As Worksheet)
-            Me.sheet = sheet
+            Me.Ps = sheet.Sheet.PageSetup
+            Me.Application = sheet.Parent.Application
         End Sub
 
-        Private ReadOnly Property Ps As IXLPageSetup
-            Get
-                Return sheet.Sheet.PageSetup
-            End Get
-        End Property
-
         Public ReadOnly Property Application As Application
-            Get
-                Return sheet.Parent.Application
-            End Get
-        End Property
 
         Public WriteOnly Property Orientation As XlPageOrientation
             Set(value As XlPageOrientation)

@@ -24,9 +24,7 @@ Namespace Microsoft.Office.Core
 
         Default Public ReadOnly Property Item(Index As String) As DocumentProperty
             Get
-                Dim prop = props.CustomProperty(Index)
-                If prop Is Nothing Then Throw New ArgumentException("No document property " & Index)
-                Return New DocumentProperty(prop)
+                Return New DocumentProperty(props.CustomProperty(Index))
             End Get
         End Property
 

@@ -12,19 +12,15 @@ Namespace Microsoft.Office.Interop.Excel
     ' A live ClosedXML range: inserted and deleted rows and columns move and resize it.
     Public Class Range
         Private ReadOnly mode As RangeMode
+        Private ReadOnly Ws As IXLWorksheet
 
         Friend Sub New(source As IXLRange, Optional mode As RangeMode = RangeMode.Cells)
             Me.Source = source
             Me.mode = mode
+            Me.Ws = source.Worksheet
         End Sub
 
         Public ReadOnly Property Source As IXLRange
-
-        Private ReadOnly Property Ws As IXLWorksheet
-            Get
-                Return Me.Source.Worksheet
-            End Get
-        End Property
 
         Public ReadOnly Property Row As Integer
             Get
@@ -142,12 +138,6 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
-        Public WriteOnly Property WrapText As Boolean
-            Set(value As Boolean)
-                Me.Source.Style.Alignment.WrapText = value
-            End Set
-        End Property
-
         Public ReadOnly Property Font As Font
             Get
                 Return New Font(Me.Source)
@@ -212,22 +202,19 @@ Namespace Microsoft.Office.Interop.Excel
             If last >= Me.Column Then Ws.Columns(Me.Column, last).AdjustToContents()
         End Sub
 
-        ' The first cell holding What (whole or part, with or without case) in search order, after After when given; or Nothing.
+        ' The first cell by rows (after After, wrapping) whose value is What or holds it, with or without case; or Nothing.
         Public Function Find(What As Object, Optional After As Range = Nothing, Optional LookIn As XlFindLookIn = XlFindLookIn.xlValues,
                              Optional LookAt As XlLookAt = XlLookAt.xlPart, Optional SearchOrder As XlSearchOrder = XlSearchOrder.xlByRows,
                              Optional SearchDirection As XlSearchDirection = XlSearchDirection.xlNext, Optional MatchCase As Boolean = False) As Range
-            Dim text = CStr(What)
             Dim comparison = If(MatchCase, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)
-            Dim forward = SearchDirection = XlSearchDirection.xlNext
-            Dim order = Function(r As Integer, c As Integer) If(forward, 1, -1) * If(SearchOrder = XlSearchOrder.xlByRows, CLng(r) << 15 Or c, CLng(c) << 21 Or r)
             Dim hits = Me.Source.CellsUsed().Where(
                 Function(cell)
-                    Dim s = If(LookIn = XlFindLookIn.xlFormulas AndAlso cell.HasFormula, "=" & cell.FormulaA1, cell.GetFormattedString())
-                    Return If(LookAt = XlLookAt.xlWhole, String.Equals(s, text, comparison), s.IndexOf(text, comparison) >= 0)
-                End Function).OrderBy(Function(cell) order(cell.Address.RowNumber, cell.Address.ColumnNumber)).ToList()
+                    Dim s = cell.GetFormattedString()
+                    Return If(LookAt = XlLookAt.xlWhole, String.Equals(s, CStr(What), comparison), s.IndexOf(CStr(What), comparison) >= 0)
+                End Function).OrderBy(Function(cell) CLng(cell.Address.RowNumber) * 16385 + cell.Address.ColumnNumber).ToList()
             If hits.Count = 0 Then Return Nothing
-            Dim start = If(After Is Nothing, Long.MinValue, order(After.Row, After.Column))
-            Return New Range(If(hits.FirstOrDefault(Function(cell) order(cell.Address.RowNumber, cell.Address.ColumnNumber) > start), hits(0)).AsRange())
+            Dim start = If(After Is Nothing, 0, CLng(After.Row) * 16385 + After.Column)
+            Return New Range(If(hits.FirstOrDefault(Function(cell) CLng(cell.Address.RowNumber) * 16385 + cell.Address.ColumnNumber > start), hits(0)).AsRange())
         End Function
     End Class
 

@@ -17,4 +17,25 @@ Public Class StartTests
         Assert.Equal(450, host.TaskPane.Width)
         Assert.Empty(Messages)
     End Sub
+
+    <Fact>
+    Public Sub RefusedLoginShowsOnlyLoginButtonUntilDataIsThere()
+        Dim missing = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
+        Dim host = Start(data:=missing)
+        Dim pane = host.Customization.ActionsPane
+        Dim login = Assert.IsType(Of Button)(Assert.Single(pane.Controls.Cast(Of Control)))
+        Assert.Equal("Anmelden", login.Text)
+        IO.File.Copy(Sample, missing)
+        login.PerformClick()
+        Assert.DoesNotContain(login, pane.Controls.Cast(Of Control))
+        Assert.NotNull(Find(Of ControlLogo)(pane))
+        Assert.Equal("Muster GmbH", Find(Of ControlClients)(pane).SelectedClient.Name)
+    End Sub
+
+    <Fact>
+    Public Sub FailingStartShowsErrorControlWithTheException()
+        Dim host = Start(prepare:=Sub(book) book.Worksheet("Resources").Cell("F5").Value = "no BAB")
+        Dim shown = Assert.IsType(Of ControlError)(Assert.Single(host.Customization.ActionsPane.Controls.Cast(Of Control)))
+        Assert.IsType(Of InvalidCastException)(shown.Exception)
+    End Sub
 End Class
