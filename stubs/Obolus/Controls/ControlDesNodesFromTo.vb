@@ -58,6 +58,8 @@ Namespace Ixtelix.Obolus.Controls
                 Return Me._desNds
             End Get
             Set(value As Api.DesignNodes)
+                ' A refilled list keeps the From and To nodes that it still holds.
+                Dim keep = {Me.SelDesNdFrom, Me.SelDesNdTo}
                 Me._nodes = New List(Of Api.DesignNode)
                 Me.cboFrom.Items.Clear()
                 Me.cboTo.Items.Clear()
@@ -82,6 +84,8 @@ Namespace Ixtelix.Obolus.Controls
                     Next
                 End If
                 Me._desNds = New Api.DesignNodes(Me._nodes)
+                Me.SelDesNdFrom = keep(0)
+                Me.SelDesNdTo = keep(1)
             End Set
         End Property
 
