@@ -362,6 +362,7 @@ Partial Friend Class LoadReportData
         ' Rows 3 to 5 above the column headers: client, business year, BAB, view and the sheet's
         ' cost centre, one a line, in one merged and bordered box.
         With sheet.Range(sheet.Cells(3, 1), sheet.Cells(5, totColumns))
+            .RowHeight = 26
             .Merge()
             .Value = String.Join(vbLf, _client.Name, _businessYear.Name, _bab.Name, _designView.Name, _desNds.Item(i).Name)
             For Each edge As Excel.XlBordersIndex In {Excel.XlBordersIndex.xlEdgeLeft, Excel.XlBordersIndex.xlEdgeTop, Excel.XlBordersIndex.xlEdgeRight, Excel.XlBordersIndex.xlEdgeBottom}

@@ -159,6 +159,12 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
+        Public WriteOnly Property RowHeight As Double
+            Set(value As Double)
+                Ws.Rows(Me.Row, Me.Source.RangeAddress.LastAddress.RowNumber).Height = value
+            End Set
+        End Property
+
         Public Sub Merge()
             Me.Source.Merge()
         End Sub
