@@ -46,7 +46,9 @@ Public Class ReportTests
         Assert.Equal("#,##0.00", cell.Style.NumberFormat.Format)
         Assert.Equal("0%", sheet.Sheet.Cell("F9").Style.NumberFormat.Format)
         Assert.True(sheet.Sheet.Cell("C7").Style.Font.Bold)
-        Assert.StartsWith("Kostenbericht I", sheet.Sheet.PageSetup.Footer.Left.GetText(ClosedXML.Excel.XLHFOccurrence.OddPages))
+        Dim footer = sheet.Sheet.PageSetup.Footer
+        Assert.StartsWith("Kostenbericht I", footer.Left.GetText(ClosedXML.Excel.XLHFOccurrence.OddPages))
+        Assert.Equal("Seite &P von &N", footer.Right.GetText(ClosedXML.Excel.XLHFOccurrence.OddPages))
         Dim handel = book.Worksheets("300-Handel")
         Assert.Equal("4200|Miete|250|1200|-950", Values(handel, 9, 5))
         Assert.Equal(250 / 1200 - 1, handel.Range("F9").Value, 12)
