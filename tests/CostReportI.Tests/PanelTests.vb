@@ -4,10 +4,6 @@ Imports Ixtelix.Obolus.Controls
 Public Class PanelTests
     Inherits HostTest
 
-    Private Shared Sub Choose(list As Control, text As String, Optional combo As String = "cboItems")
-        Find(Of ComboBox)(list, combo).SelectedItem = text
-    End Sub
-
     Private Shared Function Shown(list As Control, Optional combo As String = "cboItems") As String
         Return String.Join(",", Find(Of ComboBox)(list, combo).Items.Cast(Of Object))
     End Function

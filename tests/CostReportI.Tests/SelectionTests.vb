@@ -5,10 +5,6 @@ Imports Ixtelix.Obolus.Controls
 Public Class SelectionTests
     Inherits HostTest
 
-    Private Shared Sub Choose(list As Control, text As String, Optional combo As String = "cboItems")
-        Find(Of ComboBox)(list, combo).SelectedItem = text
-    End Sub
-
     ''' <summary>2026, Plan, cost centres Vertrieb to Handel, Ist (2025) checked and one difference.</summary>
     Private Shared Sub ChooseSelections(pane As Control)
         Choose(Find(Of ControlBusinessYears)(pane), "2026")

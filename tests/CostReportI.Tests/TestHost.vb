@@ -62,6 +62,11 @@ Public MustInherit Class HostTest
         Return Nothing
     End Function
 
+    ''' <summary>Picks an entry of a drop-down as a user would.</summary>
+    Protected Shared Sub Choose(list As Control, text As String, Optional combo As String = "cboItems")
+        Find(Of ComboBox)(list, combo).SelectedItem = text
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Me.answerer.Dispose()
         For Each host In Me.hosts
