@@ -213,14 +213,16 @@ Namespace Microsoft.Office.Interop.Excel
                              Optional LookAt As XlLookAt = XlLookAt.xlPart, Optional SearchOrder As XlSearchOrder = XlSearchOrder.xlByRows,
                              Optional SearchDirection As XlSearchDirection = XlSearchDirection.xlNext, Optional MatchCase As Boolean = False) As Range
             Dim comparison = If(MatchCase, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)
+            ' A cell's place in the search by rows.
+            Dim place = Function(row As Integer, column As Integer) CLng(row) * 16385 + column
             Dim hits = Me.Source.CellsUsed().Where(
                 Function(cell)
                     Dim s = cell.GetFormattedString()
                     Return If(LookAt = XlLookAt.xlWhole, String.Equals(s, CStr(What), comparison), s.IndexOf(CStr(What), comparison) >= 0)
-                End Function).OrderBy(Function(cell) CLng(cell.Address.RowNumber) * 16385 + cell.Address.ColumnNumber).ToList()
+                End Function).OrderBy(Function(cell) place(cell.Address.RowNumber, cell.Address.ColumnNumber)).ToList()
             If hits.Count = 0 Then Return Nothing
-            Dim start = If(After Is Nothing, 0, CLng(After.Row) * 16385 + After.Column)
-            Return New Range(If(hits.FirstOrDefault(Function(cell) CLng(cell.Address.RowNumber) * 16385 + cell.Address.ColumnNumber > start), hits(0)).AsRange())
+            Dim start = If(After Is Nothing, 0, place(After.Row, After.Column))
+            Return New Range(If(hits.FirstOrDefault(Function(cell) place(cell.Address.RowNumber, cell.Address.ColumnNumber) > start), hits(0)).AsRange())
         End Function
     End Class
 
