@@ -80,8 +80,6 @@ Partial Public NotInheritable Class ThisWorkbook
         If activeWindow IsNot Nothing Then
             Dim errorMessage = New Controls.ControlError()
             errorMessage.Exception = ex
-            ' Clears all columns of the active sheet before showing the error.
-            Me.Application.Columns.Clear()
             Me.ActionsPane.Controls.Clear()
             Me.ActionsPane.Controls.Add(errorMessage)
             Me.Application.ScreenUpdating = True

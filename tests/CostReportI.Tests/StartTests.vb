@@ -33,9 +33,13 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub FailingStartShowsErrorControlWithTheException()
-        Dim host = Start(prepare:=Sub(book) book.Worksheet("Resources").Cell("F5").Value = "no BAB")
+    Public Sub FailingStartShowsErrorControlWithTheExceptionAndKeepsTheSheet()
+        Dim host = Start(prepare:=Sub(book)
+                                      book.Worksheet("Resources").Cell("F5").Value = "no BAB"
+                                      book.Worksheet("Sheet1").Cell("A1").Value = "Meine Daten"
+                                  End Sub)
         Dim shown = Assert.IsType(Of ControlError)(Assert.Single(host.Customization.ActionsPane.Controls.Cast(Of Control)))
         Assert.IsType(Of InvalidCastException)(shown.Exception)
+        Assert.Equal("Meine Daten", host.Document.Worksheets("Sheet1").Range("A1").Value)
     End Sub
 End Class
