@@ -384,14 +384,13 @@ Friend Class ControlParameters
             If Not String.IsNullOrWhiteSpace(My.Settings.SelDesNdFromId) Then
                 strLoadValue = ReadWriteDocProperty(7, True, My.Settings.SelDesNdFromId)
             Else
-                ' Without a saved from-node the first node is taken, which needs a non-empty node
-                ' list.
-                strLoadValue = ReadWriteDocProperty(7, True, Me.ctrlDesNdsFromTo.DesNds.Item(0).Id)
+                ' Without a saved from-node the first node is taken; an empty node list gives none.
+                strLoadValue = ReadWriteDocProperty(7, True, If(Me.ctrlDesNdsFromTo.DesNds.Count > 0, Me.ctrlDesNdsFromTo.DesNds.Item(0).Id, ""))
             End If
 
             Me.ctrlDesNdsFromTo.SelDesNdFrom = Me.ctrlDesNdsFromTo.DesNds.ItemById(strLoadValue)
 
-            If Not String.IsNullOrWhiteSpace(My.Settings.SelDesNdFromId) Then
+            If Not String.IsNullOrWhiteSpace(My.Settings.SelDesNdToId) Then
                 strLoadValue = ReadWriteDocProperty(8, True, My.Settings.SelDesNdToId)
             Else
                 strLoadValue = ReadWriteDocProperty(8, True, Nothing)
@@ -764,12 +763,11 @@ ErrHand:
 
         Dim FoundRange As Excel.Range
 
-        ' The search covers only A2:A100, ignores case and matches parts of cells, so a key that
-        ' is part of a longer key in the range can hit that row instead.
+        ' The search covers only A2:A100, ignores case and matches the whole cell.
         FoundRange = wsResources.Range("A2:A100").Find( _
                      What:=resourceKey, _
                      LookIn:=XlFindLookIn.xlValues, _
-                     LookAt:=XlLookAt.xlPart, _
+                     LookAt:=XlLookAt.xlWhole, _
                      SearchOrder:=XlSearchOrder.xlByRows, _
                      SearchDirection:=XlSearchDirection.xlNext, _
                      MatchCase:=False _

@@ -184,8 +184,10 @@ Partial Friend Class LoadReportData
         Catch ex As Exception
             MessageBox.Show(ex.ToString, LoadResource("ErrorLoadingData"), MessageBoxButtons.OK)
         Finally
-            ' Runs on success and on failure, so Excel is never left with screen updating off.
+            ' Runs on success and on failure, so Excel is never left with screen updating or
+            ' alerts off.
             Workbook.Application.ScreenUpdating = True
+            Workbook.Application.DisplayAlerts = True
         End Try
     End Sub
 #End Region
@@ -294,37 +296,41 @@ Partial Friend Class LoadReportData
     Private Sub LoadNumbers(cRow As Integer, cCol As Integer, sheet As Ws, desNode As DesignNode)
         Dim firstBABIteration As Boolean = True, xCol As Integer
         Dim bYear As Ixtelix.Obolus.Api.BusinessYear = oboApp.SelectedBusinessYear
-        For Each vBab As BabViewModel In _selectedBabs
-            If firstBABIteration Then
-                xCol = cCol + 2
-            Else
-                xCol = cCol
-            End If
-            Dim bab As Ixtelix.Obolus.Api.Bab = Nothing
-            ' The key may belong to any business year of the client, so each year is made
-            ' current in turn until it is found. If none holds it, bab stays Nothing and the
-            ' next line throws into LoadSheet's Catch.
-            For Each by As BusinessYear In oboApp.SelectedClient.BusinessYears
-                oboApp.BusinessYearNr = by.Id
-                bab = oboApp.Babs.ItemByKey(vBab.BabKey)
-                If bab IsNot Nothing Then Exit For
+        Try
+            For Each vBab As BabViewModel In _selectedBabs
+                If firstBABIteration Then
+                    xCol = cCol + 2
+                Else
+                    xCol = cCol
+                End If
+                Dim bab As Ixtelix.Obolus.Api.Bab = Nothing
+                ' The key may belong to any business year of the client, so each year is made
+                ' current in turn until it is found. If none holds it, bab stays Nothing and the
+                ' next line throws into LoadSheet's Catch.
+                For Each by As BusinessYear In oboApp.SelectedClient.BusinessYears
+                    oboApp.BusinessYearNr = by.Id
+                    bab = oboApp.Babs.ItemByKey(vBab.BabKey)
+                    If bab IsNot Nothing Then Exit For
+                Next
+                ' The first sheet writes three columns (both label columns and its amounts, A to
+                ' C). Every later sheet writes one column. The returned array must match that
+                ' width and the design view's row count.
+                sheet.Range(sheet.Cells(cRow, cCol), sheet.Cells(cRow + _designView.Rows.Count - 1, xCol)).Value = bab.GetBABInvariantByColumn(vBab.Periods, desNode, _designView.Rows, firstBABIteration, False)
+                If firstBABIteration Then
+                    ' A right border after column B, from header row 7 down to the last data row,
+                    ' separates labels from amounts.
+                    sheet.Range(sheet.Cells(cRow - 2, cCol + 1), sheet.Cells(cRow + _designView.Rows.Count - 1, cCol + 1)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeRight).LineStyle = Microsoft.Office.Interop.Excel.XlLineStyle.xlContinuous
+                    cCol += 3
+                Else
+                    cCol += 1
+                End If
+                firstBABIteration = False
             Next
-            ' The first sheet writes three columns (both label columns and its amounts, A to
-            ' C). Every later sheet writes one column. The returned array must match that
-            ' width and the design view's row count.
-            sheet.Range(sheet.Cells(cRow, cCol), sheet.Cells(cRow + _designView.Rows.Count - 1, xCol)).Value = bab.GetBABInvariantByColumn(vBab.Periods, desNode, _designView.Rows, firstBABIteration, False)
-            If firstBABIteration Then
-                ' A right border after column B, from header row 7 down to the last data row,
-                ' separates labels from amounts.
-                sheet.Range(sheet.Cells(cRow - 2, cCol + 1), sheet.Cells(cRow + _designView.Rows.Count - 1, cCol + 1)).Borders(Microsoft.Office.Interop.Excel.XlBordersIndex.xlEdgeRight).LineStyle = Microsoft.Office.Interop.Excel.XlLineStyle.xlContinuous
-                cCol += 3
-            Else
-                cCol += 1
-            End If
-            firstBABIteration = False
-        Next
-        ' Restores the year that was current before the search changed BusinessYearNr.
-        oboApp.BusinessYearNr = bYear.Id
+        Finally
+            ' Restores the year that was current before the search changed BusinessYearNr, also
+            ' when the search or the data call throws.
+            oboApp.BusinessYearNr = bYear.Id
+        End Try
     End Sub
 #End Region
 #Region "DeleteEmptyRows"
@@ -397,10 +403,9 @@ Partial Friend Class LoadReportData
         Dim keyVal As String
         Dim sKeyVal As Excel.Range
         Dim foundCell As Excel.Range
-        ' xlPart matches any cell that contains the key, and the first such cell from A2 to
-        ' A100 wins. A key that is part of another key placed above it returns that row.
+        ' xlWhole matches the cell from A2 to A100 that holds the whole key.
         sKeyVal = CType(WsResource.Range("A2:A" & 100), Excel.Range).Find _
-        (resourceKey, , Excel.XlFindLookIn.xlValues, Excel.XlLookAt.xlPart,
+        (resourceKey, , Excel.XlFindLookIn.xlValues, Excel.XlLookAt.xlWhole,
          Excel.XlSearchOrder.xlByRows, Excel.XlSearchDirection.xlNext, False)
         ' A key that is not found returns "ERR_" plus the key, so it shows in the report.
         ' Without a resource sheet the result is "".

@@ -21,6 +21,8 @@ Partial Public NotInheritable Class ThisWorkbook
 
     Private Sub ThisWorkbook_Startup(sender As Object, e As EventArgs) Handles Me.Startup
         Try
+            ' A retry after a refused login lets the previous application object go first.
+            If oboApp IsNot Nothing Then DirectCast(oboApp, Ixtelix.Data.BaseManager(Of Ixtelix.Obolus.Dal.OboDataSet)).Dispose()
             oboApp = New Api.Application()
             oboApp.LoginTimeout = 30
             ' Logs in with empty user, host and database; only Status.Ok counts as logged in.
@@ -155,9 +157,8 @@ Partial Public NotInheritable Class ThisWorkbook
         Dim wsResource As Excel.Worksheet = DirectCast(Me.Worksheets("Resources"), Excel.Worksheet)
         If wsResource Is Nothing Then Return ""
 
-        ' Only A2:A100 is searched, case-insensitively and by partial match, so a key contained in
-        ' a longer key can match that key's row.
-        Dim foundRange As Excel.Range = wsResource.Range("A2:A100").Find(resourceKey, , Excel.XlFindLookIn.xlValues, Excel.XlLookAt.xlPart, Excel.XlSearchOrder.xlByRows, Excel.XlSearchDirection.xlNext, False)
+        ' Only A2:A100 is searched, case-insensitively, for the cell that holds the whole key.
+        Dim foundRange As Excel.Range = wsResource.Range("A2:A100").Find(resourceKey, , Excel.XlFindLookIn.xlValues, Excel.XlLookAt.xlWhole, Excel.XlSearchOrder.xlByRows, Excel.XlSearchDirection.xlNext, False)
         ' Returned when the key is missing or all language cells are empty, e.g. "cmdLoginText"
         ' gives "ERR_cmdLoginText".
         Dim errorText = "ERR_" & resourceKey
