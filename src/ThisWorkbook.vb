@@ -15,7 +15,7 @@ Partial Public NotInheritable Class ThisWorkbook
 
     Private oboApp As Api.Application
 
-    Private isLogged As Api.MessageTransmitter.Types.MessageBasis.Status
+    Private loginStatus As Api.MessageTransmitter.Types.MessageBasis.Status
 
     Private ctrlLogo As Controls.ControlLogo
 
@@ -26,12 +26,12 @@ Partial Public NotInheritable Class ThisWorkbook
             oboApp = New Api.Application()
             oboApp.LoginTimeout = 30
             ' Logs in with empty user, host and database; only Status.Ok counts as logged in.
-            isLogged = oboApp.Login(String.Empty, String.Empty, String.Empty)
+            loginStatus = oboApp.Login(String.Empty, String.Empty, String.Empty)
 
             ' Runs before the panels are built so the login button is shown or removed to match
             ' this login result.
             Call InitLoginButton()
-            If isLogged = Api.MessageTransmitter.Types.MessageBasis.Status.Ok Then
+            If loginStatus = Api.MessageTransmitter.Types.MessageBasis.Status.Ok Then
                 '(Adding Controls in ActionsPane)
                 ctrlLogo = New Controls.ControlLogo()
                 Me.ActionsPane.Controls.Add(ctrlLogo)
@@ -50,7 +50,7 @@ Partial Public NotInheritable Class ThisWorkbook
     End Sub
     ''' <summary>'''Helper Method</summary>
     Private Sub InitLoginButton()
-        If isLogged = Api.MessageTransmitter.Types.MessageBasis.Status.Ok Then
+        If loginStatus = Api.MessageTransmitter.Types.MessageBasis.Status.Ok Then
             ' The Contains checks keep repeated startups from adding or removing the button twice.
             If Me.ActionsPane.Controls.Contains(Me.cmdLogin) Then
                 Me.ActionsPane.Controls.Remove(Me.cmdLogin)
@@ -161,10 +161,10 @@ Partial Public NotInheritable Class ThisWorkbook
         Dim foundRange As Excel.Range = wsResource.Range("A2:A100").Find(resourceKey, , Excel.XlFindLookIn.xlValues, Excel.XlLookAt.xlWhole, Excel.XlSearchOrder.xlByRows, Excel.XlSearchDirection.xlNext, False)
         ' Returned when the key is missing or all language cells are empty, e.g. "cmdLoginText"
         ' gives "ERR_cmdLoginText".
-        Dim errorText = "ERR_" & resourceKey
+        Dim resourceText = "ERR_" & resourceKey
 
         If foundRange Is Nothing Then
-            Return errorText
+            Return resourceText
         End If
 
         If foundRange.Count > 1 Then
@@ -200,11 +200,11 @@ Partial Public NotInheritable Class ThisWorkbook
                 resourceValue = DirectCast(wsResource.Cells(foundRange.Row, column), Excel.Range).Value
             End If
         End If
-        If resourceValue IsNot Nothing Then errorText = resourceValue.ToString()
+        If resourceValue IsNot Nothing Then resourceText = resourceValue.ToString()
         ' Releases the COM references taken by this call.
         If Runtime.InteropServices.Marshal.IsComObject(wsResource) Then Runtime.InteropServices.Marshal.ReleaseComObject(wsResource)
         If Runtime.InteropServices.Marshal.IsComObject(foundRange) Then Runtime.InteropServices.Marshal.ReleaseComObject(foundRange)
-        Return errorText
+        Return resourceText
     End Function
 
 End Class
