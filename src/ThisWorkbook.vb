@@ -3,14 +3,14 @@ Imports Excel = Microsoft.Office.Interop.Excel
 
 Partial Public NotInheritable Class ThisWorkbook
 
-    ''' <summary>'''Close Actions-Pane-Logo</summary>
+    ''' <summary>Close Actions-Pane-Logo</summary>
     Private isKilled As Boolean = False
 
     Private WithEvents ctrlParameters As ControlParameters
 
     Private WithEvents lrd As LoadReportData
 
-    ''' <summary>'''Button Login</summary>
+    ''' <summary>Button Login</summary>
     Private WithEvents cmdLogin As New Button
 
     Private oboApp As Api.Application
@@ -48,7 +48,7 @@ Partial Public NotInheritable Class ThisWorkbook
             ClearActionPaneAndShowError(ex)
         End Try
     End Sub
-    ''' <summary>'''Helper Method</summary>
+    ''' <summary>Helper Method</summary>
     Private Sub InitLoginButton()
         If loginStatus = Api.MessageTransmitter.Types.MessageBasis.Status.Ok Then
             ' The Contains checks keep repeated startups from adding or removing the button twice.
@@ -66,7 +66,7 @@ Partial Public NotInheritable Class ThisWorkbook
             End If
         End If
     End Sub
-    ''' <summary>'''AddIn Activate (TaskPane öffnen)</summary>
+    ''' <summary>AddIn Activate (TaskPane öffnen)</summary>
     Private Sub ThisWorkbook_ActivateEvent() Handles Me.ActivateEvent
         If isKilled = False Then
             Me.Application.DisplayDocumentActionTaskPane = True
@@ -74,7 +74,7 @@ Partial Public NotInheritable Class ThisWorkbook
             Me.Application.CommandBars("Task Pane").Width = 450
         End If
     End Sub
-    ''' <summary>'''Bei fehler Controls entfernen und fehler melden</summary>
+    ''' <summary>Bei fehler Controls entfernen und fehler melden</summary>
     Friend Sub ClearActionPaneAndShowError(ex As System.Exception)
         'show error message here
         Dim activeWindow = Me.Application.ActiveWindow
@@ -87,7 +87,7 @@ Partial Public NotInheritable Class ThisWorkbook
             Me.Application.ScreenUpdating = True
         End If
     End Sub
-    ''' <summary>'''Schliessen ActionPane</summary>
+    ''' <summary>Schliessen ActionPane</summary>
     Private Sub ThisWorkbook_BeforeClose(ByRef Cancel As Boolean) Handles Me.BeforeClose
         If ctrlParameters IsNot Nothing Then
             ' Runs before the application object is disposed and cleared below.
@@ -102,13 +102,13 @@ Partial Public NotInheritable Class ThisWorkbook
             ctrlParameters.oboApp = Nothing
         End If
     End Sub
-    ''' <summary>'''ClickEvent Speichern</summary>
+    ''' <summary>ClickEvent Speichern</summary>
     Private Sub ThisWorkbook_BeforeSave(ByVal SaveAsUI As Boolean, ByRef Cancel As Boolean) Handles Me.BeforeSave
         If ctrlParameters IsNot Nothing Then
             ctrlParameters.SaveParameters()
         End If
     End Sub
-    ''' <summary>'''ClickEvent Update</summary>
+    ''' <summary>ClickEvent Update</summary>
     Private Sub ctrlParameters_UpdateFired() Handles ctrlParameters.cmdUpdateClicked
         Dim errorText = ctrlParameters.ErrorText
         ' A validation text from the panel stops the load before any workbook is created.
@@ -146,7 +146,7 @@ Partial Public NotInheritable Class ThisWorkbook
         ' The panel is flagged as updating from the LoadingData event until LoadedData fires.
         ctrlParameters.UpdatingData = True
     End Sub
-    ''' <summary>'''Login OBOLUS Bearbeiter Fach, Host, Datenbank</summary>
+    ''' <summary>Login OBOLUS Bearbeiter Fach, Host, Datenbank</summary>
     Private Sub cmdLogin_Click(sender As Object, e As EventArgs) Handles cmdLogin.Click
         ' Retrying reruns the whole startup, so a successful login builds the pane and removes the
         ' button.
