@@ -22,7 +22,7 @@ Partial Public NotInheritable Class ThisWorkbook
     Private Sub ThisWorkbook_Startup(sender As Object, e As EventArgs) Handles Me.Startup
         Try
             ' A retry after a refused login lets the previous application object go first.
-            If oboApp IsNot Nothing Then DirectCast(oboApp, Ixtelix.Data.BaseManager(Of Ixtelix.Obolus.Dal.OboDataSet)).Dispose()
+            If oboApp IsNot Nothing Then oboApp.Dispose()
             oboApp = New Api.Application()
             oboApp.LoginTimeout = 30
             ' Logs in with empty user, host and database; only Status.Ok counts as logged in.
@@ -77,9 +77,8 @@ Partial Public NotInheritable Class ThisWorkbook
     ''' <summary>Bei fehler Controls entfernen und fehler melden</summary>
     Friend Sub ClearActionPaneAndShowError(ex As System.Exception)
         'show error message here
-        Dim activeWindow = Me.Application.ActiveWindow
         ' With no active window the exception is not shown.
-        If activeWindow IsNot Nothing Then
+        If Me.Application.ActiveWindow IsNot Nothing Then
             Dim errorMessage = New Controls.ControlError()
             errorMessage.Exception = ex
             Me.ActionsPane.Controls.Clear()
@@ -94,7 +93,7 @@ Partial Public NotInheritable Class ThisWorkbook
             ctrlParameters.SaveLastSettings()
         End If
         If oboApp IsNot Nothing Then
-            DirectCast(oboApp, Ixtelix.Data.BaseManager(Of Ixtelix.Obolus.Dal.OboDataSet)).Dispose()
+            oboApp.Dispose()
         End If
         oboApp = Nothing
         If ctrlParameters IsNot Nothing Then
