@@ -216,13 +216,13 @@ Partial Friend Class LoadReportData
                     ' length is negative and Mid throws.
                     Dim babAnzeigename As String = Mid(vBab.Description, 1, vBab.Description.IndexOf("(") - 1)
                     Dim vPeriods As String = ""
-                    Dim tmpVar = CType(vBab.Periods, Periods).ToString.Replace(" ", "")
+                    Dim periodsText = CType(vBab.Periods, Periods).ToString.Replace(" ", "")
                     ' With several periods, the first keeps its text, loses leading zeros and
                     ' gets ": " before its digits. Then comes " - " and the digits of the last
                     ' period. A value such as "Month01,Month02,Month03" becomes "Month: 1 -
                     ' 3".
-                    If tmpVar.Contains(",") Then
-                        For Each c As Char In tmpVar
+                    If periodsText.Contains(",") Then
+                        For Each c As Char In periodsText
                             If CStr(c) = "," Then Exit For
                             If CStr(c) <> "0" OrElse IsNumeric(Right(vPeriods, 1)) Then
                                 If IsNumeric(c) AndAlso Not IsNumeric(Right(vPeriods, 1)) Then
@@ -233,21 +233,21 @@ Partial Friend Class LoadReportData
                         Next
                         ' LastIndexOf is zero-based and Mid one-based, so the slice starts at
                         ' the comma. Non-digits are skipped in the loop below.
-                        tmpVar = Mid(tmpVar, tmpVar.LastIndexOf(",") + 1)
+                        periodsText = Mid(periodsText, periodsText.LastIndexOf(",") + 1)
                         vPeriods = vPeriods + " - "
-                        For Each c As Char In tmpVar
+                        For Each c As Char In periodsText
                             If CStr(c) <> "0" OrElse IsNumeric(Right(vPeriods, 1)) Then
                                 If IsNumeric(c) Then vPeriods = vPeriods & c
                             End If
                         Next
                     Else
-                        For i As Integer = 1 To tmpVar.Length
-                            If Not IsNumeric(Right(tmpVar, i + 1)) Then
-                                tmpVar = tmpVar.Insert(tmpVar.Length - i, " ")
+                        For i As Integer = 1 To periodsText.Length
+                            If Not IsNumeric(Right(periodsText, i + 1)) Then
+                                periodsText = periodsText.Insert(periodsText.Length - i, " ")
                                 Exit For
                             End If
                         Next
-                        vPeriods = tmpVar
+                        vPeriods = periodsText
                     End If
                     CType(.Cells(cRow + 6, cCol + cColumn), Rng).Value = babAnzeigename
                     CType(.Cells(cRow + 7, cCol + cColumn), Rng).Value = vPeriods
@@ -364,13 +364,13 @@ Partial Friend Class LoadReportData
     End Sub
 #End Region
 #Region "DrawTextBox"
-    Private Sub DrawTextBox(totColumns As Integer, i As Integer, sheet As Ws)
+    Private Sub DrawTextBox(totColumns As Integer, nodeIndex As Integer, sheet As Ws)
         ' Rows 3 to 5 above the column headers: client, business year, BAB, view and the sheet's
         ' cost centre, one a line, in one merged and bordered box.
         With sheet.Range(sheet.Cells(3, 1), sheet.Cells(5, totColumns))
             .RowHeight = 26
             .Merge()
-            .Value = String.Join(vbLf, _client.Name, _businessYear.Name, _bab.Name, _designView.Name, _desNds.Item(i).Name)
+            .Value = String.Join(vbLf, _client.Name, _businessYear.Name, _bab.Name, _designView.Name, _desNds.Item(nodeIndex).Name)
             For Each edge As Excel.XlBordersIndex In {Excel.XlBordersIndex.xlEdgeLeft, Excel.XlBordersIndex.xlEdgeTop, Excel.XlBordersIndex.xlEdgeRight, Excel.XlBordersIndex.xlEdgeBottom}
                 .Borders(edge).LineStyle = Excel.XlLineStyle.xlContinuous
             Next
@@ -379,19 +379,19 @@ Partial Friend Class LoadReportData
 #End Region
 #Region "SetFormat"
     Private Sub SetFormat(rng As Excel.Range, tmpWs As Ws)
-        Dim desNode As Excel.Range
+        Dim labelCell As Excel.Range
         For i As Integer = 1 To rng.Rows.Count Step 1
             Dim tmpCells As Excel.Range = rng.Range(tmpWs.Cells(i, 1), tmpWs.Cells(i, rng.Columns.Count))
-            desNode = rng.Item(i, 1)
+            labelCell = rng.Item(i, 1)
             ' An empty label cell is given "1" so a format key exists, and it is emptied again
             ' after formatting.
-            If desNode.Value() Is Nothing Then desNode.Value() = "1"
-            tmpCells.SetFormat(_designView, desNode.Value().ToString)
-            If desNode.Value() = "1" Then
-                desNode.Value() = ""
+            If labelCell.Value() Is Nothing Then labelCell.Value() = "1"
+            tmpCells.SetFormat(_designView, labelCell.Value().ToString)
+            If labelCell.Value() = "1" Then
+                labelCell.Value() = ""
             End If
             If System.Runtime.InteropServices.Marshal.IsComObject(tmpCells) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(tmpCells)
-            If System.Runtime.InteropServices.Marshal.IsComObject(desNode) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(desNode)
+            If System.Runtime.InteropServices.Marshal.IsComObject(labelCell) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(labelCell)
         Next i
     End Sub
 #End Region
@@ -401,21 +401,21 @@ Partial Friend Class LoadReportData
             Return ""
         End If
         Dim keyVal As String
-        Dim sKeyVal As Excel.Range
+        Dim foundRange As Excel.Range
         Dim foundCell As Excel.Range
         ' xlWhole matches the cell from A2 to A100 that holds the whole key.
-        sKeyVal = CType(WsResource.Range("A2:A" & 100), Excel.Range).Find _
+        foundRange = CType(WsResource.Range("A2:A" & 100), Excel.Range).Find _
         (resourceKey, , Excel.XlFindLookIn.xlValues, Excel.XlLookAt.xlWhole,
          Excel.XlSearchOrder.xlByRows, Excel.XlSearchDirection.xlNext, False)
         ' A key that is not found returns "ERR_" plus the key, so it shows in the report.
         ' Without a resource sheet the result is "".
         keyVal = "ERR_" & resourceKey
-        If sKeyVal Is Nothing Then
+        If foundRange Is Nothing Then
             Return keyVal
         End If
 
-        If sKeyVal.Count > 1 Then
-            MessageBox.Show(String.Format(LoadResource("ErrorResourceKeyNotUnique"), resourceKey, sKeyVal.Count.ToString), LoadResource("ErrorTitle"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+        If foundRange.Count > 1 Then
+            MessageBox.Show(String.Format(LoadResource("ErrorResourceKeyNotUnique"), resourceKey, foundRange.Count.ToString), LoadResource("ErrorTitle"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return ""
         End If
 
@@ -434,7 +434,7 @@ Partial Friend Class LoadReportData
                 colNr = 4
         End Select
 
-        foundCell = CType(WsResource.Cells(sKeyVal.Row, colNr), Excel.Range)
+        foundCell = CType(WsResource.Cells(foundRange.Row, colNr), Excel.Range)
         Dim kValue As Object = foundCell.Value
 
         ' An empty French cell falls back to German, and an empty German cell to English. If
@@ -442,12 +442,12 @@ Partial Friend Class LoadReportData
         If kValue Is Nothing OrElse kValue.ToString.Length < 1 Then
             If colNr = 4 Then
                 colNr = 3
-                foundCell = CType(WsResource.Cells(sKeyVal.Row, colNr), Excel.Range)
+                foundCell = CType(WsResource.Cells(foundRange.Row, colNr), Excel.Range)
                 kValue = foundCell.Value
             End If
             If kValue Is Nothing OrElse (Len(kValue.ToString) < 1 And colNr = 3) Then
                 colNr = 2
-                foundCell = CType(WsResource.Cells(sKeyVal.Row, colNr), Excel.Range)
+                foundCell = CType(WsResource.Cells(foundRange.Row, colNr), Excel.Range)
                 kValue = foundCell.Value
             End If
         End If
