@@ -170,7 +170,7 @@ Partial Friend Class LoadReportData
                 For Each cSheet As Ws In Workbook.Sheets
                     ' Hidden sheets cannot be activated. The window settings below apply to
                     ' the active window, so each sheet is activated first.
-                    If cSheet.Visible <> 0 Then
+                    If cSheet.Visible <> Excel.XlSheetVisibility.xlSheetHidden Then
                         cSheet.Activate()
                         cSheet.PageSetup.Application.ActiveWindow.DisplayGridlines = False
                         cSheet.PageSetup.Application.ActiveWindow.DisplayHeadings = False
@@ -198,7 +198,7 @@ Partial Friend Class LoadReportData
             Dim cColumn As Integer
             ' Selecting row 9 before freezing keeps rows 1 to 8, the title and column headers,
             ' in view. FreezePanes acts on the active window.
-            sheet.Rows(cRow + 8 & "").Select()
+            sheet.Rows(cRow + 8).Select()
             Workbook.Application.ActiveWindow.FreezePanes = True
             With sheet
                 With .Range(.Cells(cRow, cCol), .Cells(cRow + 1, cCol + 1))
@@ -223,8 +223,8 @@ Partial Friend Class LoadReportData
                     ' 3".
                     If periodsText.Contains(",") Then
                         For Each c As Char In periodsText
-                            If CStr(c) = "," Then Exit For
-                            If CStr(c) <> "0" OrElse IsNumeric(Right(vPeriods, 1)) Then
+                            If c = ","c Then Exit For
+                            If c <> "0"c OrElse IsNumeric(Right(vPeriods, 1)) Then
                                 If IsNumeric(c) AndAlso Not IsNumeric(Right(vPeriods, 1)) Then
                                     vPeriods = vPeriods + ": "
                                 End If
@@ -236,7 +236,7 @@ Partial Friend Class LoadReportData
                         periodsText = Mid(periodsText, periodsText.LastIndexOf(",") + 1)
                         vPeriods = vPeriods + " - "
                         For Each c As Char In periodsText
-                            If CStr(c) <> "0" OrElse IsNumeric(Right(vPeriods, 1)) Then
+                            If c <> "0"c OrElse IsNumeric(Right(vPeriods, 1)) Then
                                 If IsNumeric(c) Then vPeriods = vPeriods & c
                             End If
                         Next
@@ -404,7 +404,7 @@ Partial Friend Class LoadReportData
         Dim foundRange As Excel.Range
         Dim foundCell As Excel.Range
         ' xlWhole matches the cell from A2 to A100 that holds the whole key.
-        foundRange = CType(WsResource.Range("A2:A" & 100), Excel.Range).Find _
+        foundRange = WsResource.Range("A2:A100").Find _
         (resourceKey, , Excel.XlFindLookIn.xlValues, Excel.XlLookAt.xlWhole,
          Excel.XlSearchOrder.xlByRows, Excel.XlSearchDirection.xlNext, False)
         ' A key that is not found returns "ERR_" plus the key, so it shows in the report.
@@ -464,9 +464,9 @@ Partial Friend Class LoadReportData
         If ColumnNumber > 26 Then
             ' Valid for 1 to 702 (A to ZZ). For 28, floor(27/26) = 1 gives "A" and 27 mod 26 =
             ' 1 gives "B", so the result is "AB".
-            ColumnNumberToLetter = Chr((Math.Floor((ColumnNumber - 1) / 26) + 64)).ToString() & Chr((ColumnNumber - 1) Mod 26 + 65).ToString()
+            ColumnNumberToLetter = Chr(Math.Floor((ColumnNumber - 1) / 26) + 64) & Chr((ColumnNumber - 1) Mod 26 + 65)
         Else
-            ColumnNumberToLetter = Chr(ColumnNumber + 64).ToString()
+            ColumnNumberToLetter = Chr(ColumnNumber + 64)
         End If
     End Function
 

@@ -314,7 +314,7 @@ Namespace Microsoft.Office.Interop.Excel
             Return Me.Lines(Index, RangeMode.Columns)
         End Function
 
-        ' All rows, row n, or "9".
+        ' All rows, or row n.
         Public Function Rows(Optional Index As Object = Nothing) As Range
             Return Me.Lines(Index, RangeMode.Rows)
         End Function
