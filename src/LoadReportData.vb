@@ -106,7 +106,7 @@ Partial Friend Class LoadReportData
                     LoadHeader(1, 1, tmpWs)
                     LoadNumbers(9, 1, tmpWs, _desNds.Item(i))
                     LoadDiff(7, 1, tmpWs, lRow)
-                    ' Two label columns plus one per sheet and one per diff; 3 sheets and 2
+                    ' Two label columns plus one per BAB and one per diff; 3 BABs and 2
                     ' diffs give 7.
                     Dim totColumns = 2 + _selectedBabs.Count + _selectedDiffs.Count
                     If _updateCheckBoxChecked Then
@@ -312,8 +312,8 @@ Partial Friend Class LoadReportData
                     bab = oboApp.Babs.ItemByKey(vBab.BabKey)
                     If bab IsNot Nothing Then Exit For
                 Next
-                ' The first sheet writes three columns (both label columns and its amounts, A to
-                ' C). Every later sheet writes one column. The returned array must match that
+                ' The first BAB writes three columns (both label columns and its amounts, A to
+                ' C). Every later BAB writes one column. The returned array must match that
                 ' width and the design view's row count.
                 sheet.Range(sheet.Cells(cRow, cCol), sheet.Cells(cRow + _designView.Rows.Count - 1, xCol)).Value = bab.GetBABInvariantByColumn(vBab.Periods, desNode, _designView.Rows, firstBABIteration, False)
                 If firstBABIteration Then
@@ -338,7 +338,7 @@ Partial Friend Class LoadReportData
         Dim totCountColumns As Integer = totColumns - 2
         Dim rngTMP = tmpWs.Range(tmpWs.Cells(9, totColumns + 1), tmpWs.Cells(9 + _designView.Rows.Count - 1, totColumns + 1))
         ' The helper column right of the report counts blank and zero cells across the amount
-        ' and diff columns. Example: 3 sheets and 2 diffs give totColumns 7, a helper in H,
+        ' and diff columns. Example: 3 BABs and 2 diffs give totColumns 7, a helper in H,
         ' and RC[-5]:RC[-1] covering C to G. An empty string from the ratio formula counts as
         ' blank.
         rngTMP.FormulaR1C1 = "=COUNTBLANK(RC[-" & totCountColumns & "]:RC[-1]) + COUNTIF(RC[-" & totCountColumns & "]:RC[-1],""=0"")"
